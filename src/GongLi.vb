@@ -96,14 +96,14 @@ Public Class GongLi
         If isQingMingJie(dateWihtYear) = True Then
             result = "清明节"
         End If
-        Dim rilishuzu() As String = Split("1月1日新年,2月14日情人节,3月8日妇女节,3月12日植树节,4月1日愚人节,5月1日劳动节,6月1日国际儿童节,7月1日香港回归纪念日,8月1日中国人民解放军建军节,10月1日国庆节,10月31日万圣节,11月1日万圣节,12月31日元旦", ",")
-        Dim yinlirilishuzu() As String = Split("正月初一春节,正月初二春节,正月初三春节,正月十五元宵,二月初二春龙节,五月初五端午节,七月初七七夕节,七月十五中元节,八月十五中秋节,九月初九重阳节,腊月初八腊八节,腊月廿四小年,腊月三十除夕", ",")
+        Dim rilishuzu() As String = Split("1月1,2月14,3月8,3月12,4月1,5月1,6月1,7月1,8月1,10月1,10月31,11月1,12月31", ",")
+        Dim yinlirilishuzu() As String = Split("正月初一,正月初二,二月初二,正月十五,五月初五,七月初七,七月十五,八月十五,九月初九,腊月初八,正月初三,腊月廿四,腊月三十", ",")
         Dim solarPosition As Integer = getposition(Month(dateWihtYear) & "月" & Day(dateWihtYear), rilishuzu)
         Select Case solarPosition
             Case 0
                 result = result + ""
             Case 1
-                result = result + "社会主义伟大祖国"
+                result = result + "新年"
             Case 2
                 result = result + "情人节"
             Case 3
@@ -123,11 +123,11 @@ Public Class GongLi
             Case 10
                 result = result + "国庆节"
             Case 11
-                result = result + "国庆节"
+                result = result + "万圣节"
             Case 12
                 result = result + "万圣节"
             Case 13
-                result = result + "万圣节"
+                result = result + "元旦"
             Case 14
                 result = result + "元旦"
             Case 15
@@ -146,12 +146,12 @@ Public Class GongLi
         ' Only the text after the first 年 is matched.
         Dim lunarPosition As Integer = getposition(strYinliDate.Substring(strYinliDate.IndexOf("年") + 1), yinlirilishuzu)
         ' The separator is added only when Qingming or a solar holiday was already found.
-        If result.Length > 0 Then
-            result = result + "年"
+        If result.Length > 0 And lunarPosition > 0 Then
+            result = result + " "
         End If
         Select Case lunarPosition
-            Case 1, 2
-                If GetYinLiDate(DateAdd("d", 1, dateWihtYear).ToShortDateString) = "正月初二春节" Then
+            Case 1, 2, 11
+                If GetYinLiDate(DateAdd("d", 1, dateWihtYear).ToShortDateString).EndsWith("正月初二") Then
                     result = result + "春节"
                 Else
                     result = result + "过年"
@@ -159,7 +159,7 @@ Public Class GongLi
             Case 3
                 result = result + "春龙节"
             Case 4
-                result = result + "春龙节"
+                result = result + "元宵"
             Case 5
                 result = result + "端午节"
             Case 6
@@ -169,9 +169,13 @@ Public Class GongLi
             Case 8
                 result = result + "中秋节"
             Case 9
-                result = result + "中秋节"
+                result = result + "重阳节"
             Case 10
                 result = result + "腊八节"
+            Case 12
+                result = result + "小年"
+            Case 13
+                result = result + "除夕"
             Case Else
                 result = result + ""
         End Select

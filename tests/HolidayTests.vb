@@ -3,6 +3,8 @@ Public Class HolidayTests
     Public Sub NamesTheHolidaysOfADate()
         Assert.Equal("万圣节", GongLi.holidayName(#10/31/2024#))
         Assert.Equal("中秋节", GongLi.holidayName(#9/17/2024#))
+        Assert.Equal("元宵", GongLi.holidayName(#2/24/2024#))
+        Assert.Equal("除夕", GongLi.holidayName(#2/9/2024#))
         Assert.Equal("清明节", GongLi.holidayName(#4/4/2024#))
         Assert.Equal("国庆节 中秋节", GongLi.holidayName(#10/1/2001#))
         Assert.Equal("", GongLi.holidayName(#3/1/2024#))

@@ -16,26 +16,26 @@ Public Class GongLi
         If MyYear > 2100 OrElse MyYear < 1901 Then
             Return ""
         Else
-            Dim tempDate(1) As String
-            Dim isRight As Date, tempData As String, CurrentYear As Integer, CurrentMonth As Integer
-            Dim CurrentDay As Integer, MonthAdd As Integer
+            Dim yearRecord(1) As String
+            Dim NewYearDate As Date, monthLengths As String, CurrentYear As Integer, CurrentMonth As Integer
+            Dim DaysInMonth As Integer, MonthAdd As Integer
             Dim IntervalDay As Integer, i As Integer, LMonth As Integer, LDay As Integer
-            Dim tmpMonthDay(59) As String, strHeavenlyStem As String, strTerrestrialBranch As String
-            Dim strAnimals As String, strTableMonth As String
+            Dim strStemBranches(59) As String, strMonth As String, strStemBranch As String
+            Dim strAnimals As String, strDay As String
             Try
-                tempDate(0) = YearTable.Substring((MyYear - 1900 - 1) * 19, 18)
-                tempDate(1) = YearTable.Substring((MyYear - 1900 - 0) * 19, 18)
+                yearRecord(0) = YearTable.Substring((MyYear - 1900 - 1) * 19, 18)
+                yearRecord(1) = YearTable.Substring((MyYear - 1900 - 0) * 19, 18)
                 CurrentYear = MyYear : i = 1
                 ' Steps back to the previous year's record when the date falls before this year's
                 ' lunar start day, read from characters 15–18. Only one step back is possible: a
-                ' second would index tempDate(-1), and the Catch then returns an empty string.
+                ' second would index yearRecord(-1), and the Catch then returns an empty string.
                 Do
-                    LMonth = CInt(Mid(tempDate(i), 15, 2))
-                    LDay = CInt(Mid(tempDate(i), 17, 2))
-                    isRight = DateSerial(CurrentYear, LMonth, LDay)
+                    LMonth = CInt(Mid(yearRecord(i), 15, 2))
+                    LDay = CInt(Mid(yearRecord(i), 17, 2))
+                    NewYearDate = DateSerial(CurrentYear, LMonth, LDay)
                     ' The +1 makes the start day itself day 1. For example, a start of 1 Feb and a
                     ' date of 3 Feb give 3.
-                    IntervalDay = CInt(DateDiff(DateInterval.Day, isRight, CurrentDate) + 1)
+                    IntervalDay = CInt(DateDiff(DateInterval.Day, NewYearDate, CurrentDate) + 1)
                     If IntervalDay <= 0 Then
                         CurrentYear = CurrentYear - 1
                         i = i - 1
@@ -43,21 +43,21 @@ Public Class GongLi
                         Exit Do
                     End If
                 Loop
-                tempData = Left(tempDate(i), 14)
+                monthLengths = Left(yearRecord(i), 14)
                 ' The 14th character holds the leap month number, and 0 means there is none.
-                MonthAdd = Val("&H" & Right(tempData, 1)) 'extract leap month
+                MonthAdd = Val("&H" & Right(monthLengths, 1)) 'extract leap month
                 If MonthAdd > 0 Then
                     ' Moves the 13th month-length digit to just after the leap month, so the
                     ' digits follow calendar order. For example, MonthAdd = 4 gives digits 1–4,
                     ' then 13, then 5–12.
-                    tempData = Left(tempData, MonthAdd) + Mid(tempData, 13, 1) + Mid(tempData, MonthAdd + 1)
+                    monthLengths = Left(monthLengths, MonthAdd) + Mid(monthLengths, 13, 1) + Mid(monthLengths, MonthAdd + 1)
                 End If
-                tempData = Left(tempData, 13)
+                monthLengths = Left(monthLengths, 13)
                 CurrentMonth = 1
                 Do While CurrentMonth <= 13
                     ' A digit of 0 means a 29-day month and 1 means a 30-day month.
-                    CurrentDay = 29 + CInt(Mid(tempData, CurrentMonth, 1))
-                    If IntervalDay <= CurrentDay Then
+                    DaysInMonth = 29 + CInt(Mid(monthLengths, CurrentMonth, 1))
+                    If IntervalDay <= DaysInMonth Then
                         If MonthAdd > 0 Then
                             ' The slot right after MonthAdd is the leap month. Later slots shift
                             ' down by one so LMonth stays within 1–12.
@@ -70,24 +70,24 @@ Public Class GongLi
                         LDay = IntervalDay
                         Exit Do
                     Else
-                        IntervalDay = IntervalDay - CurrentDay
+                        IntervalDay = IntervalDay - DaysInMonth
                     End If
                     CurrentMonth = CurrentMonth + 1
                 Loop
-                strTableMonth = Mid("初一初二初三初四初五初六初七初八初九初十十一十二十三十四十五十六十七十八十九二十廿一廿二廿三廿四廿五廿六廿七廿八廿九三十", (LDay - 1) * 2 + 1, 2)
-                strHeavenlyStem = Mid("正二三四五六七八九十冬腊", LMonth, 1) & "月"
+                strDay = Mid("初一初二初三初四初五初六初七初八初九初十十一十二十三十四十五十六十七十八十九二十廿一廿二廿三廿四廿五廿六廿七廿八廿九三十", (LDay - 1) * 2 + 1, 2)
+                strMonth = Mid("正二三四五六七八九十冬腊", LMonth, 1) & "月"
                 For CurrentMonth = 0 To 59
-                    tmpMonthDay(CurrentMonth) = Mid("甲乙丙丁戊己庚辛壬癸", (CurrentMonth Mod 10) + 1, 1) & Mid("子丑寅卯辰巳午未申酉戌亥", (CurrentMonth Mod 12) + 1, 1)
+                    strStemBranches(CurrentMonth) = Mid("甲乙丙丁戊己庚辛壬癸", (CurrentMonth Mod 10) + 1, 1) & Mid("子丑寅卯辰巳午未申酉戌亥", (CurrentMonth Mod 12) + 1, 1)
                 Next
                 ' CurrentYear is the lunar year, so it can be one less than the calendar year. The
                 ' cycle index is (year - 4) Mod 60, so 1984 gives 0.
-                strTerrestrialBranch = tmpMonthDay((CurrentYear - 4) Mod 60)
+                strStemBranch = strStemBranches((CurrentYear - 4) Mod 60)
                 strAnimals = Mid("鼠牛虎兔龙蛇马羊猴鸡狗猪", ((CurrentYear - 4) Mod 12) + 1, 1)
-                If isLeapMonth Then strHeavenlyStem = "润" & strHeavenlyStem
+                If isLeapMonth Then strMonth = "润" & strMonth
             Catch
                 Return ""
             End Try
-            Return strTerrestrialBranch & strAnimals & "年" & strHeavenlyStem & strTableMonth
+            Return strStemBranch & strAnimals & "年" & strMonth & strDay
         End If
 
     End Function

@@ -11,8 +11,6 @@ Public Class GongLi
         If IsDate(strDate) = False Then Return ""
         Dim CurrentDate As Date = CDate(strDate)
         Dim MyYear As Integer = Year(CurrentDate)
-        Dim MyMonth As Integer = Month(CurrentDate)
-        Dim MyDay As Integer = CInt(CurrentDate.ToString("yyyyMMdd"))
         If MyYear > 2100 OrElse MyYear < 1901 Then
             Return ""
         Else
